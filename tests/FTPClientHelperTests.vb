@@ -11,8 +11,8 @@ Public Class FTPClientHelperTests
         Return name
     End Function
 
-    Private Shared Function Helper(Optional ByVal server As String = Server, Optional ByVal pUseSSL As Boolean = False) As PelbeTor.FTPClientHelper
-        Return New PelbeTor.FTPClientHelper(server, "anonymous", "x", True, pUseSSL, "", "/pub")
+    Private Shared Function Helper(Optional ByVal host As String = Server, Optional ByVal pUseSSL As Boolean = False) As PelbeTor.FTPClientHelper
+        Return New PelbeTor.FTPClientHelper(host, "anonymous", "x", True, pUseSSL, "", "/pub")
     End Function
 
     <Fact>
